@@ -7,9 +7,10 @@ Public Class CompactDatabaseTests
     Next
   End Sub
 
-  Private Function Run() As Integer
+  Private Function Run(Optional ByVal Language As String = "C") As Integer
     Dim start As New ProcessStartInfo("mono", "CompactDatabase.exe") With {.UseShellExecute = False}
     start.EnvironmentVariables("MONO_IOMAP") = "all"
+    start.EnvironmentVariables("LC_ALL") = Language
     Using program = Process.Start(start)
       program.WaitForExit()
       Return program.ExitCode
@@ -23,11 +24,11 @@ Public Class CompactDatabaseTests
     End Using
   End Function
 
-  <Fact>
-  Public Sub CompactsBacksUpAndStampsRepairDate()
+  <Theory, InlineData("C"), InlineData("fr_FR.UTF-8")>
+  Public Sub CompactsBacksUpAndStampsRepairDate(ByVal Language As String)
     Query("Ease.mdb", File.ReadAllText("Ease.sql"))
     Dim before = File.ReadAllBytes("Ease.mdb")
-    Assert.Equal(0, Run())
+    Assert.Equal(0, Run(Language))
     Assert.StartsWith("*** Compact Database completed successfully at ", File.ReadAllLines("CompactDatabase.log").Last())
     Assert.Equal(Date.Today, Query("Ease.mdb", "SELECT RepairDate FROM tblSystemDefaults"))
     Assert.Equal(before, File.ReadAllBytes("Ease.bak"))
