@@ -142,7 +142,7 @@ CompactErr:
     'to the standard Access .mdb file format for the where statement
     ' such as WHERE Variable = #12/12/2006#
 
-    varValue = CStr(DateTime.Parse(varValue).ToString(DATE_FORMAT_NO_COMMA, Globalization.CultureInfo.InvariantCulture))
+    varValue = DateTime.Parse(varValue).ToString(DATE_FORMAT_NO_COMMA, Globalization.CultureInfo.InvariantCulture)
 
     ' Access date literals are delimited by "#", for example "#Aug 18 2016#".
     zdate = "#" & varValue & "#"
