@@ -96,28 +96,21 @@ ErrorHandler:
 1:  On Error GoTo CompactErr:
 
 2:  Dim JRO As Object
-3:  Dim strConn As String
-4:  Dim strConn_New As String
+4:  Dim DBName_New As String
 5:
     'Compact and Repair the database
 6:
 7:  JRO = CreateObject("JRO.JetEngine")
-8:  Dim DBPath As String = DBName
     ' The target name is the source with its last character changed to "N", so "...\Ease.mdb"
     ' becomes "...\Ease.mdN" in the same folder. The old file is then deleted and the new one
     ' renamed over it.
-    Dim DBName_Old As String
+11: DBName_New = Left(DBName, Len(DBName) - 1) & "N"
 
-9:  strConn = DBPath
-10: DBName_Old = strConn
-11: strConn_New = Left(strConn, Len(strConn) - 1) & "N"
+12: JRO.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DBName & ";Jet OLEDB:Database Password=YOUR_DB_PASSWORD", "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DBName_New & ";Jet OLEDB:Engine Type=5;Jet OLEDB:Database Password=YOUR_DB_PASSWORD")
 
-12: JRO.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DBPath & ";Jet OLEDB:Database Password=YOUR_DB_PASSWORD", "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strConn_New & ";Jet OLEDB:Engine Type=5;Jet OLEDB:Database Password=YOUR_DB_PASSWORD")
-
-13: If Right(strConn_New, 1) = "N" Then
-14:   Kill(DBName_Old)
-15:   Rename(strConn_New, DBName_Old)
-16:   strConn_New = DBName_Old
+13: If Right(DBName_New, 1) = "N" Then
+14:   Kill(DBName)
+15:   Rename(DBName_New, DBName)
 17:
     End If
 
